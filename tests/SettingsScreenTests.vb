@@ -180,8 +180,10 @@ Public Class SettingsScreenTests
         Assert.Equal({"", "Down", "Up", "Down", "Up", ""}, {rows(0)(1), rows(0)(2), rows(1)(1), rows(1)(2), rows(2)(1), rows(2)(2)}.Select(Function(cell) If(cell = "", "", If(cell.Contains("alt=""Up"""), "Up", "Down"))))
         page = host.Click(page, rows(0)(2))
         Assert.Equal({"b", "a", "c"}, Labels(page))
-        page = host.Click(page, Site.Rows(page)(2)(1))
+        page = host.Click(page, Site.Rows(page)(1)(2))
         Assert.Equal({"b", "c", "a"}, Labels(page))
+        page = host.Click(page, Site.Rows(page)(2)(1))
+        Assert.Equal({"b", "a", "c"}, Labels(page))
     End Sub
 
     <Fact>

@@ -7,8 +7,9 @@ cd "$(dirname "$0")"
 PORT=${PORT:-8080}
 SITE=$PWD/.site/$PORT
 [ -n "$NO_BUILD" ] || dotnet build src -v q -nologo
-[ -f "$SITE/nginx.pid" ] && kill "$(cat "$SITE/nginx.pid")" 2>/dev/null || true
-[ -f "$SITE/mono.pid" ] && kill "$(cat "$SITE/mono.pid")" 2>/dev/null || true
+for pid in $(cat "$SITE"/*.pid 2>/dev/null); do
+    kill "$pid" 2>/dev/null && while kill -0 "$pid" 2>/dev/null; do sleep 0.1; done
+done
 rm -rf "$SITE"
 mkdir -p "$SITE/bin" "$SITE/tmp" "$SITE/DesktopModules/IxmeRa.Analytics"
 cp -r stubs/site/. "$SITE/"
@@ -37,7 +38,6 @@ http {
     }
 }
 CONF
-export MONO_IOMAP=all
 nohup fastcgi-mono-server4 /applications=/:"$SITE" /socket=tcp:127.0.0.1:$((PORT + 1)) > "$SITE/mono.log" 2>&1 &
 echo $! > "$SITE/mono.pid"
 nginx -c "$SITE/nginx.conf" -p "$SITE"

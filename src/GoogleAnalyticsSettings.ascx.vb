@@ -102,6 +102,8 @@ Partial Public Class GoogleAnalyticsSettings
                 Dim strDisabledNetworks As String = String.Empty
                 Dim strSampleRate As String = String.Empty
                 Dim strForceSsl As String = String.Empty
+                Dim strDomainName As String = String.Empty
+                Dim strAnonymize As String = String.Empty
 
                 If config IsNot Nothing Then
 
@@ -127,6 +129,10 @@ Partial Public Class GoogleAnalyticsSettings
                                 strSampleRate = configSetting.SettingValue
                             Case "forcessl"
                                 strForceSsl = configSetting.SettingValue
+                            Case "domainname"
+                                strDomainName = configSetting.SettingValue
+                            Case "anonymize"
+                                strAnonymize = configSetting.SettingValue
                         End Select
                     Next
 
@@ -176,6 +182,12 @@ Partial Public Class GoogleAnalyticsSettings
                         cbxForceSsl.Checked = False
                     Else
                         cbxForceSsl.Checked = Boolean.Parse(strForceSsl)
+                    End If
+
+                    txtDomainName.Text = strDomainName
+
+                    If String.IsNullOrEmpty(strAnonymize) = False Then
+                        chkAnonymize.Checked = Boolean.Parse(strAnonymize)
                     End If
 
 
@@ -229,25 +241,6 @@ Partial Public Class GoogleAnalyticsSettings
 
                     pnlSegmentCreation.Visible = False
                     pnlSettings.Visible = True
-
-                    Dim arrTabs As List(Of TabInfo)
-
-                    arrTabs = TabController.GetPortalTabs(PortalId, Null.NullInteger, False, True)
-
-                    ddlTabs.DataTextField = "IndentedTabName"
-                    ddlTabs.DataValueField = "TabId"
-                    ddlTabs.DataSource = arrTabs
-                    ddlTabs.DataBind()
-                    ' The "All" entries are inserted after DataBind because binding replaces the
-                    ' list's items.
-                    ddlTabs.Items.Insert(0, New ListItem("<All Pages>", "-1"))
-
-                    ddlRoles.DataValueField = "RoleID"
-                    ddlRoles.DataTextField = "RoleName"
-
-                    ddlRoles.DataSource = (New RoleController).GetPortalRoles(PortalId)
-                    ddlRoles.DataBind()
-                    ddlRoles.Items.Insert(0, New ListItem("<All Roles>", "-1"))
                 Else
                     ' With no saved configuration, the form starts in basic URL mode with admins
                     ' tracked and the default segment name.
@@ -262,7 +255,29 @@ Partial Public Class GoogleAnalyticsSettings
                     pnlSegmentCreation.Visible = False
 
                     cbxTrackAdminUsers.Checked = True
+
+                    ' Drafts left from an abandoned visit are dropped here as well.
+                    ClearCachedRules()
                 End If
+
+                Dim arrTabs As List(Of TabInfo)
+
+                arrTabs = TabController.GetPortalTabs(PortalId, Null.NullInteger, False, True)
+
+                ddlTabs.DataTextField = "IndentedTabName"
+                ddlTabs.DataValueField = "TabId"
+                ddlTabs.DataSource = arrTabs
+                ddlTabs.DataBind()
+                ' The "All" entries are inserted after DataBind because binding replaces the
+                ' list's items.
+                ddlTabs.Items.Insert(0, New ListItem("<All Pages>", "-1"))
+
+                ddlRoles.DataValueField = "RoleID"
+                ddlRoles.DataTextField = "RoleName"
+
+                ddlRoles.DataSource = (New RoleController).GetPortalRoles(PortalId)
+                ddlRoles.DataBind()
+                ddlRoles.Items.Insert(0, New ListItem("<All Roles>", "-1"))
             End If
         Catch ex As Exception
             ProcessModuleLoadException(Me, ex)
@@ -281,7 +296,8 @@ Partial Public Class GoogleAnalyticsSettings
 
             setting = New AnalyticsSetting()
             setting.SettingName = "UrlParameter"
-            setting.SettingValue = txtUrlParameter.Text
+            ' Basic URL mode stores no parameter, so the next load opens in basic mode again.
+            setting.SettingValue = If(rblUrlMode.SelectedValue = "2", txtUrlParameter.Text, String.Empty)
             config.Settings.Add(setting)
 
             setting = New AnalyticsSetting()
@@ -321,8 +337,7 @@ Partial Public Class GoogleAnalyticsSettings
                 End If
             End If
 
-            ' The domain name is written only when entered. Page_Load reads neither DomainName nor
-            ' Anonymize back into the form.
+            ' The domain name is written only when entered.
             If String.IsNullOrEmpty(txtDomainName.Text) = False Then
                 setting = New AnalyticsSetting()
                 setting.SettingName = "DomainName"
@@ -385,9 +400,10 @@ Partial Public Class GoogleAnalyticsSettings
                 rule = GetCachedRules.Item(e.Item.ItemIndex)
                 If rule IsNot Nothing Then
 
+                    ' With the selection cleared, a null role (-1) shows the leading "<All Roles>" item.
+                    ddlRoles.ClearSelection()
                     If Not Null.IsNull(rule.RoleId) Then
                         If ddlRoles.Items.FindByValue(rule.RoleId) IsNot Nothing Then
-                            ddlRoles.ClearSelection()
                             ddlRoles.Items.FindByValue(rule.RoleId).Selected = True
                         End If
                     End If
@@ -497,6 +513,7 @@ Partial Public Class GoogleAnalyticsSettings
         Response.Redirect(Globals.NavigateURL(PortalSettings.HomeTabId), True)
     End Sub
     Private Sub cmdCancelSegment_Click(sender As Object, e As EventArgs) Handles cmdCancelSegment.Click
+        cmdUpdateSegment.Attributes.Remove("index")
         ToggleVisibleMode()
     End Sub
     Private Sub cmdUpdateSegment_Click(sender As Object, e As EventArgs) Handles cmdUpdateSegment.Click
@@ -598,7 +615,9 @@ Partial Public Class GoogleAnalyticsSettings
 
                     objTab = objTabs.GetTab(rule.TabId, PortalId, False)
 
-                    e.Item.Cells(6).Text = objTab.TabName
+                    If objTab IsNot Nothing Then
+                        e.Item.Cells(6).Text = objTab.TabName
+                    End If
                 End If
             End If
 

@@ -51,20 +51,23 @@ Public Class SettingsScreenTests
         Assert.Null(Site.Field(page, "txtUrlParameter"))
         Assert.Equal("on", Site.Field(page, "cbxTrackAdminUsers"))
         Assert.Equal("role", Site.Field(page, "tbxSegmentName"))
+        page = host.Post(host.Post(page, "cmdSegmentAdd=x"), "ddlRoles=2", "ddlTabs=3", "tbxLabel=x", "cmdUpdateSegment=x")
+        Assert.Equal({"Subscribers", "x", "Gadgets"}, Site.Rows(page)(0).Skip(4))
     End Sub
 
     <Fact>
     Public Sub OpensWithTheSavedConfiguration()
-        Save("universal", "TrackingId=UA-7-1;UrlParameter=utm;EnableHost=True;EnableAdmin=False;SegmentName=member;DisabledNetworks=127.0.0.0/8;SampleRate=25;ForceSSL=True", "-1,-1,all", "1,3,gadgets")
+        Save("universal", "TrackingId=UA-7-1;UrlParameter=utm;EnableHost=True;EnableAdmin=False;SegmentName=member;DisabledNetworks=127.0.0.0/8;SampleRate=25;ForceSSL=True;DomainName=example.org;Anonymize=True", "-1,-1,all", "1,3,gadgets", "2,99,gone")
         Dim page = host.Open()
         Dim fields = Site.FormFields(page).Where(Function(f) Not f.Key.StartsWith("__")).ToDictionary(Function(f) f.Key.Substring(16), Function(f) f.Value)
         Assert.Equal(New Dictionary(Of String, String) From {
             {"txtTrackingId", "UA-7-1"}, {"rblUrlMode", "2"}, {"txtUrlParameter", "utm"}, {"rblTrackingMode", "universal"},
-            {"cbxTrackSuperUsers", "on"}, {"txtDisableIPs", "127.0.0.0/8"}, {"txtSampleRate", "25"}, {"txtDomainName", ""},
-            {"cbxForceSsl", "on"}, {"tbxSegmentName", "member"}}, fields)
+            {"cbxTrackSuperUsers", "on"}, {"txtDisableIPs", "127.0.0.0/8"}, {"txtSampleRate", "25"}, {"txtDomainName", "example.org"},
+            {"chkAnonymize", "on"}, {"cbxForceSsl", "on"}, {"tbxSegmentName", "member"}}, fields)
         Dim rows = Site.Rows(page)
         Assert.Equal({"&lt;All Roles&gt;", "all", "&lt;All Pages&gt;"}, rows(0).Skip(4))
         Assert.Equal({"Registered Users", "gadgets", "Gadgets"}, rows(1).Skip(4))
+        Assert.Equal({"Subscribers", "gone", "&nbsp;"}, rows(2).Skip(4))
         Assert.Empty(Site.Messages(page))
         Dim editor = host.Post(page, "cmdSegmentAdd=x").Html
         Assert.Contains(">...Gadgets</option>", editor)
@@ -129,9 +132,12 @@ Public Class SettingsScreenTests
 
     <Fact>
     Public Sub TheUrlModeShowsAndHidesTheUrlParameterBox()
-        Dim page = host.Change(host.Open(), "rblUrlMode", "2")
-        Assert.Equal("", Site.Field(page, "txtUrlParameter"))
-        Assert.Null(Site.Field(host.Change(page, "rblUrlMode", "1"), "txtUrlParameter"))
+        Save("universal", "UrlParameter=utm")
+        Dim page = host.Change(host.Open(), "rblUrlMode", "1")
+        Assert.Null(Site.Field(page, "txtUrlParameter"))
+        Assert.Equal("utm", Site.Field(host.Change(page, "rblUrlMode", "2"), "txtUrlParameter"))
+        host.Post(page, "cmdUpdate=x")
+        Assert.Equal("1", Site.Field(host.Open(), "rblUrlMode"))
     End Sub
 
     <Fact>
@@ -170,6 +176,10 @@ Public Class SettingsScreenTests
         Assert.Equal({"widgets", "all"}, Labels(page))
         page = host.Post(host.Post(page, "cmdSegmentAdd=x"), "tbxLabel=more", "cmdUpdateSegment=x")
         Assert.Equal({"widgets", "all", "more"}, Labels(page))
+        page = host.Click(page, Site.Rows(page)(1)(0))
+        Assert.Equal("-1", Site.Field(page, "ddlRoles"))
+        page = host.Post(host.Post(host.Post(page, "cmdCancelSegment=x"), "cmdSegmentAdd=x"), "tbxLabel=last", "cmdUpdateSegment=x")
+        Assert.Equal({"widgets", "all", "more", "last"}, Labels(page))
     End Sub
 
     <Fact>

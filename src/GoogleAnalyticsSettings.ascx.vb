@@ -60,29 +60,29 @@ Partial Public Class GoogleAnalyticsSettings
     Handles MyBase.Load
         Try
             If Not Page.IsPostBack Then
-                Dim acegfg As AnalyticsEngineConfiguration = AnalyticsEngineConfiguration.GetConfig
-                Dim ctc As CurrentTrackingConfig = CurrentTrackingConfig.missing
-                Dim aeg As AnalyticsEngine
-                If acegfg IsNot Nothing Then
-                    If acegfg.AnalyticsEngines.Count > 0 Then
-                        ' Every engine overwrites ctc, so the last engine in the list decides the
-                        ' result. A later engine that does not belong to the add-on resets the
-                        ' result to missing.
-                        For Each aeg In acegfg.AnalyticsEngines
-                            If aeg.EngineType.Contains("IxmeRa.Analytics") Then
+                Dim engineConfig As AnalyticsEngineConfiguration = AnalyticsEngineConfiguration.GetConfig
+                Dim trackingConfig As CurrentTrackingConfig = CurrentTrackingConfig.missing
+                Dim engine As AnalyticsEngine
+                If engineConfig IsNot Nothing Then
+                    If engineConfig.AnalyticsEngines.Count > 0 Then
+                        ' Every engine overwrites trackingConfig, so the last engine in the list
+                        ' decides the result. A later engine that does not belong to the add-on
+                        ' resets the result to missing.
+                        For Each engine In engineConfig.AnalyticsEngines
+                            If engine.EngineType.Contains("IxmeRa.Analytics") Then
                                 ' The checks run in this order, so a template containing several
                                 ' of these markers counts as the first one matched.
-                                If aeg.ScriptTemplate.Contains("analytics.js") Then
-                                    ctc = CurrentTrackingConfig.universal
-                                ElseIf aeg.ScriptTemplate.Contains("dc.js") Then
-                                    ctc = CurrentTrackingConfig.doubleclick
-                                ElseIf aeg.ScriptTemplate.Contains("_gaq") Then
-                                    ctc = CurrentTrackingConfig.async
+                                If engine.ScriptTemplate.Contains("analytics.js") Then
+                                    trackingConfig = CurrentTrackingConfig.universal
+                                ElseIf engine.ScriptTemplate.Contains("dc.js") Then
+                                    trackingConfig = CurrentTrackingConfig.doubleclick
+                                ElseIf engine.ScriptTemplate.Contains("_gaq") Then
+                                    trackingConfig = CurrentTrackingConfig.async
                                 Else
-                                    ctc = CurrentTrackingConfig.standard
+                                    trackingConfig = CurrentTrackingConfig.standard
                                 End If
                             Else
-                                ctc = CurrentTrackingConfig.missing
+                                trackingConfig = CurrentTrackingConfig.missing
                             End If
                         Next
                     End If
@@ -219,19 +219,19 @@ Partial Public Class GoogleAnalyticsSettings
                         ' mode is unknown, the settings panels are hidden behind the
                         ' missing-config message.
                         If strTrackingMode = "default" Then
-                            If ctc <> CurrentTrackingConfig.standard Then
+                            If trackingConfig <> CurrentTrackingConfig.standard Then
                                 ShowMissingConfig()
                             End If
                         ElseIf strTrackingMode = "async" Then
-                            If ctc <> CurrentTrackingConfig.async Then
+                            If trackingConfig <> CurrentTrackingConfig.async Then
                                 ShowMissingConfig()
                             End If
                         ElseIf strTrackingMode = "doubleclick" Then
-                            If ctc <> CurrentTrackingConfig.doubleclick Then
+                            If trackingConfig <> CurrentTrackingConfig.doubleclick Then
                                 ShowMissingConfig()
                             End If
                         ElseIf strTrackingMode = "universal" Then
-                            If ctc <> CurrentTrackingConfig.universal Then
+                            If trackingConfig <> CurrentTrackingConfig.universal Then
                                 ShowMissingConfig()
                             End If
                         Else
@@ -444,36 +444,36 @@ Partial Public Class GoogleAnalyticsSettings
     ''' Moves a cached rule up or down in the list by the given offset.
     ''' </summary>
     ''' <param name="index"></param>
-    ''' <param name="int"></param>
+    ''' <param name="offset"></param>
     ''' <remarks></remarks>
-    Private Sub Reorder(index As Integer, int As Integer)
+    Private Sub Reorder(index As Integer, offset As Integer)
         Dim all As AnalyticsRuleCollection = GetCachedRules()
-        Dim this As AnalyticsRule = all.Item(index)
+        Dim movedRule As AnalyticsRule = all.Item(index)
         ' Worked example: for rules [A,B,C,D], moving B down gives index 1 and newIndex 2. After
         ' removal the list is [A,C,D], and the loop emits A, C, then B before D, giving [A,C,B,D].
         ' Callers must keep newIndex within 0 to Count-1, or the moved rule is dropped.
-        Dim newIndex As Integer = index + int
-        Dim index2 As Integer
+        Dim newIndex As Integer = index + offset
+        Dim position As Integer
         Dim temp As New AnalyticsRuleCollection ' stores items temporarily as they're removed
 
         all.RemoveAt(index)
-        index2 = 0
+        position = 0
         For Each rule As AnalyticsRule In all
-            If index2 = newIndex Then
+            If position = newIndex Then
                 ' reinsert the record
-                temp.Add(this)
+                temp.Add(movedRule)
             End If
 
             temp.Add(rule)
 
-            index2 += 1
+            position += 1
         Next
 
         ' simply add this to the list in the last place
         ' because the for each loop wouldn't detect anything
         ' after the last iteration of the containing loop
         If newIndex = temp.Count Then
-            temp.Add(this)
+            temp.Add(movedRule)
         End If
 
         UpdateCachedRules(temp)

@@ -313,7 +313,7 @@ Partial Public Class GoogleAnalyticsSettings
             setting = New AnalyticsSetting()
             setting.SettingName = "SegmentName"
             ' Spaces are removed from the segment name before it is stored.
-            setting.SettingValue = tbxSegmentName.Text.Replace(" ", String.Empty).ToString()
+            setting.SettingValue = tbxSegmentName.Text.Replace(" ", String.Empty)
             config.Settings.Add(setting)
 
             setting = New AnalyticsSetting()
@@ -604,7 +604,7 @@ Partial Public Class GoogleAnalyticsSettings
                 If rule.RoleId = -1 Then
                     e.Item.Cells(4).Text = "&lt;All Roles&gt;"
                 Else
-                    e.Item.Cells(4).Text = Globals.GetRoleName(CInt(rule.RoleId))
+                    e.Item.Cells(4).Text = Globals.GetRoleName(rule.RoleId)
                 End If
 
                 If rule.TabId = -1 Then
